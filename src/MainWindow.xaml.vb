@@ -559,7 +559,7 @@ Partial Public Class MainWindow
                     Dim CredAs = NormalizeName(Actor.CreditedAs.Trim)
                     ' Change the string into string-empty...
                     If CredAs.ToLower = Actor.FullName.ToLower Then CredAs = String.Empty
-                    If Actor.CreditedAs <> String.Empty Then
+                    If CredAs <> String.Empty Then
                         ' Fill the namelist. Names at the same position in the list/dictionaries match.
                         If Not namesList.ContainsKey(CredAs) Then
                             namesList.Add(CredAs, Actor.FullName.Trim)
@@ -585,7 +585,7 @@ Partial Public Class MainWindow
             Next
             m_Bgw.ReportProgress(-2)
             i = 0
-            For Each name In m_FullNames.Keys
+            For Each name As String In m_FullNames.Keys
                 i += 1
                 If i Mod 10 = 0 Then
                     m_Bgw.ReportProgress(i)
