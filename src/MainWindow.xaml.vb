@@ -572,6 +572,7 @@ Partial Public Class MainWindow
                 For Each credit In Profile.Credits
                     Dim CredAs = NormalizeName(credit.CreditedAs.Trim)
                     credit.FullName = NormalizeName(credit.FullName)
+                    If CredAs.ToLower = credit.FullName.ToLower Then CredAs = String.Empty
                     If CredAs <> String.Empty Then
                         If Not namesList.ContainsKey(CredAs) Then
                             namesList.Add(CredAs, credit.FullName.Trim)

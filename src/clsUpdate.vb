@@ -64,16 +64,17 @@ Public Class clsUpdate
                 ' An unreachable list returns False without the error window.
                 Return False
             End Try
-            Dim VReader As New StreamReader(vstream)
-            Do While VReader.Peek >= 0
-                ' Splits on whitespace; lines without exactly two fields are skipped. A name
-                ' listed twice makes Add throw, and the entries read so far are kept.
-                Dim parts() As String = VReader.ReadLine().Split
-                If parts.Count = 2 Then
-                    dict.Add(parts(0), parts(1))
-                    ret = True
-                End If
-            Loop
+            Using VReader As New StreamReader(vstream)
+                Do While VReader.Peek >= 0
+                    ' Splits on whitespace; lines without exactly two fields are skipped. A name
+                    ' listed twice makes Add throw, and the entries read so far are kept.
+                    Dim parts() As String = VReader.ReadLine().Split
+                    If parts.Count = 2 Then
+                        dict.Add(parts(0), parts(1))
+                        ret = True
+                    End If
+                Loop
+            End Using
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

@@ -52,7 +52,7 @@ Public Class winError
             Dim MailSubject As String = String.Format("Error in {0}", txtProgram.Text)
             ' %0D%0A is a URL-encoded CR LF, the line break inside a mailto body.
             Dim MailBody As String = String.Format("{0} ver. {1}%0D%0ATime: {2}%0D%0AOS: {3}%0D%0A%0D%0A{4}", _
-                                                   txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbNewLine, "%0D%0A"))
+                                                   txtProgram.Text, txtVersion.Text, txtTime.Text, txtOS.Text, txtError.Text.Replace(vbLf, "%0D%0A"))
             Process.Start(String.Format("mailto:{0}?subject={1}&body={2}", MailAdress, MailSubject, MailBody))
         Catch ex As Exception
             MessageBox.Show("Unable to create email")
