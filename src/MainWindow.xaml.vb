@@ -647,12 +647,7 @@ Partial Public Class MainWindow
                 ' Only groups backed by more than one credit record are listed. A pair seen on a
                 ' single credit gives one hit and is skipped.
                 If NumberOfHits(List, m_CredList) > 1 Then
-                    Dim ListBoxText = List.ToArray
-                    Dim ResultString = String.Join(" / ", ListBoxText)
-
-                    Dim ScrIndex As New ListBoxItem
-                    ScrIndex.Content = ResultString
-                    ScrIndex.Tag = ListBoxText
+                    Dim ResultString = String.Join(" / ", List.ToArray)
                     Dim CommonName As String = GetCommonName(List)
                     Dim NewRow As DataRow
                     NewRow = m_DataTable.NewRow
