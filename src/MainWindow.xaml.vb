@@ -72,7 +72,7 @@ Partial Public Class MainWindow
                 m_MultiList.Clear()
                 ' Handlers are attached to the new ProData before Load so no event is missed.
                 AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+                AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
                 mnuShowProcessing.Header = "Loading the xml file"
                 pbarLoad.Value = 0
                 m_objData.Load(ofDialog.FileName, String.Empty)
@@ -100,7 +100,7 @@ Partial Public Class MainWindow
     ''' <summary>
     ''' Loading is completed. Do the names check
     ''' </summary>
-    Private Sub objData_RunWorkedCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+    Private Sub objData_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Try
             g_Dict = m_objData.ProfilerDictionary
             m_List = m_objData.TitleList
@@ -325,8 +325,8 @@ Partial Public Class MainWindow
         Try
             Dim namelist As New List(Of String)
             For Each item In ComNameList
-                Dim NameList2 As List(Of String) = g_CName.GetCommonName(item)
-                For Each entry In NameList2
+                Dim entries As List(Of String) = g_CName.GetCommonName(item)
+                For Each entry In entries
                     Dim Subentry As String = entry.Split("|"c)(0)
                     If Not namelist.Contains(Subentry) Then
                         namelist.Add(Subentry)
@@ -360,42 +360,42 @@ Partial Public Class MainWindow
             ' Column 0 holds the group's names joined with " / " in m_Bgw_RunWorkerCompleted.
             ' Splitting on "/" and trimming gets them back.
             Dim ComparisonName As String = CType(grdNames.SelectedItem, DataRowView)(0).ToString
-            For Each String1 As String In ComparisonName.Split("/"c)
-                ComNameList.Add(String1.Trim)
+            For Each name As String In ComparisonName.Split("/"c)
+                ComNameList.Add(name.Trim)
             Next
             CredWindow = New winCredits(ComparisonName)
             CredWindow.Owner = Me
             ' Get the profiles
-            Dim profile As New CredStruct
+            Dim cred As New CredStruct
             Dim credList As New List(Of CredStruct)
             ' Every actor and crew credit is scanned, including those without a credited-as name,
             ' so the window lists all credits for the group's names, not only the ones in
             ' m_CredList.
             For Each prof In g_Dict.Values
                 For Each actor In prof.Actors
-                    profile.Id = prof.ID
-                    profile.CollectionNumber = prof.CollectionNumber
-                    profile.Title = prof.Title
-                    profile.FullName = NormalizeName(actor.FullName)
+                    cred.Id = prof.ID
+                    cred.CollectionNumber = prof.CollectionNumber
+                    cred.Title = prof.Title
+                    cred.FullName = NormalizeName(actor.FullName)
 
-                    profile.BirthYear = actor.BirthYear.ToString
-                    profile.CredName = NormalizeName(actor.CreditedAs)
+                    cred.BirthYear = actor.BirthYear.ToString
+                    cred.CredName = NormalizeName(actor.CreditedAs)
                     ' A zero birth year is shown blank rather than as "0".
-                    If profile.BirthYear = "0" Then profile.BirthYear = String.Empty
-                    If ComNameList.Contains(profile.FullName) Or ComNameList.Contains(profile.CredName) Then
-                        credList.Add(profile)
+                    If cred.BirthYear = "0" Then cred.BirthYear = String.Empty
+                    If ComNameList.Contains(cred.FullName) Or ComNameList.Contains(cred.CredName) Then
+                        credList.Add(cred)
                     End If
                 Next actor
                 For Each credit In prof.Credits
-                    profile.Id = prof.ID
-                    profile.CollectionNumber = prof.CollectionNumber
-                    profile.Title = prof.Title
-                    profile.FullName = NormalizeName(credit.FullName)
-                    profile.BirthYear = credit.BirthYear.ToString
-                    profile.CredName = NormalizeName(credit.CreditedAs)
-                    If profile.BirthYear = "0" Then profile.BirthYear = String.Empty
-                    If ComNameList.Contains(profile.FullName) Or ComNameList.Contains(profile.CredName) Then
-                        credList.Add(profile)
+                    cred.Id = prof.ID
+                    cred.CollectionNumber = prof.CollectionNumber
+                    cred.Title = prof.Title
+                    cred.FullName = NormalizeName(credit.FullName)
+                    cred.BirthYear = credit.BirthYear.ToString
+                    cred.CredName = NormalizeName(credit.CreditedAs)
+                    If cred.BirthYear = "0" Then cred.BirthYear = String.Empty
+                    If ComNameList.Contains(cred.FullName) Or ComNameList.Contains(cred.CredName) Then
+                        credList.Add(cred)
                     End If
                 Next credit
             Next prof
@@ -591,15 +591,15 @@ Partial Public Class MainWindow
                 If i Mod 10 = 0 Then
                     m_Bgw.ReportProgress(i)
                 End If
-                Dim xName As String = m_FullNames(name)
+                Dim credName As String = m_FullNames(name)
                 ' AndAlso binds tighter than OrElse, so a name qualifies when its first
                 ' credited-as name is also the full name of a credit that carries a credited-as
                 ' name, or when the name itself is another entry's credited-as name. Example:
                 ' "John Smith" credited as "Johnny Smith", with "Johnny Smith" elsewhere as a full
                 ' name credited as "J. Smith", puts "John Smith" in the check list.
-                If m_FullNames.ContainsValue(xName) AndAlso namesList.ContainsValue(xName) OrElse m_FullNames.ContainsValue(name) AndAlso namesList.ContainsValue(name) Then
+                If m_FullNames.ContainsValue(credName) AndAlso namesList.ContainsValue(credName) OrElse m_FullNames.ContainsValue(name) AndAlso namesList.ContainsValue(name) Then
                     If Not m_NamesToCheck.ContainsKey(name) Then
-                        m_NamesToCheck.Add(name, xName)
+                        m_NamesToCheck.Add(name, credName)
                     End If
                 End If
             Next

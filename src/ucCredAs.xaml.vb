@@ -115,7 +115,7 @@ Public Class ucCredAs
         End Try
     End Sub
 
-    Private Sub grdCredAs_KeyDown(sender As Object, e As KeyEventArgs) Handles grdCredAs.PreviewKeyDown
+    Private Sub grdCredAs_PreviewKeyDown(sender As Object, e As KeyEventArgs) Handles grdCredAs.PreviewKeyDown
         Try
             If e.Key = Key.Delete Then ' Do we delete a row?
                 If grdCredAs.SelectedItem Is Nothing Then Return
